@@ -1,0 +1,7 @@
+Namespace My
+    Partial Friend Class MyApplication
+        Protected Overrides Sub OnCreateMainForm()
+            Me.MainForm = Global.Convertir_BBDD_Pagos_Euro_Internacionales_a_ASCII.frmEntrada
+        End Sub
+    End Class
+End Namespace
