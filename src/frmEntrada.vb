@@ -547,7 +547,7 @@ Public Class frmEntrada
                         ' Position 8 of the entry is the record type: "1" for a beneficiary, "2"
                         ' for an account.
                         refe = Mid(sLinTmp, 17, 12)
-                        nomb = Mid(sLinTmp, 30, 36)
+                        nomb = Mid(sLinTmp, 30, 40)
                         domi = Mid(sLinTmp, 71, 70)
                         loca = Mid(sLinTmp, 142, 31)
                         prov = Mid(sLinTmp, 174, 36)
@@ -629,7 +629,7 @@ Public Class frmEntrada
             If int1 = True Then
                 Mid(sLiBas, 6, 1) = "1"
             Else
-                int1 = Not Len(cpos) = 5
+                int1 = Not Len(Trim(cpos)) = 5
                 If int1 = True Then
                     Mid(sLiBas, 6, 1) = "2"
                 Else
