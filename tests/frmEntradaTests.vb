@@ -83,7 +83,7 @@ Public Class frmEntradaTests
         Assert.Equal(5, txt.Length)
         Assert.Equal("BEN001       COMPAGNIE GENERALE DES EAUX DE PARIS SAS 10 RUE DE RIVOLI", Left(txt(2), 70))
         Assert.Equal("FR" & Space(11) & "FR7630006000011234567890189        BNPAFRPPXXX", Mid(txt(2), 250, 59))
-        Assert.All(txt, Sub(l) Assert.Equal(If(l.StartsWith("BEN"), 821, l.Length), l.Length))
+        Assert.All(txt.Skip(2), Sub(l) Assert.Equal(821, l.Length))
         Assert.StartsWith("BEN003 ", txt(4))
         Dim log As String() = File.ReadAllLines(Path.ChangeExtension(fichero, "log"))
         Assert.Equal(New String() {"HOLLANDSE HANDEL BV", "Error BENEFICIARIO SIN REFERENCIA", "Error en CODIGO POSTAL",
