@@ -19,26 +19,26 @@ Public Class frmEntradaTests
     ' Clicks a control while a timer answers each modal window: the file dialog gets the file
     ' name (Nothing cancels it) and a message box is closed once its text is kept in avisos.
     Private Sub Pulsar(ByVal control As Control, ByVal fichero As String)
-        Dim reloj As New Timer() With {.Interval = 100}
-        AddHandler reloj.Tick,
-            Sub()
-                For Each f As Form In Application.OpenForms
-                    If Not f.Modal Then Continue For
-                    If TypeOf f.ActiveControl Is ComboBox And fichero IsNot Nothing Then
-                        f.ActiveControl.Text = fichero
-                        CType(f.AcceptButton, Button).PerformClick()
-                    ElseIf TypeOf f.ActiveControl Is ComboBox Then
-                        CType(f.CancelButton, Button).PerformClick()
-                    Else
-                        avisos.Add(f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f))
-                        f.Close()
-                    End If
-                    Exit For
-                Next
-            End Sub
-        reloj.Start()
-        GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(control, New Object() {EventArgs.Empty})
-        reloj.Dispose()
+        Using reloj As New Timer() With {.Interval = 100}
+            AddHandler reloj.Tick,
+                Sub()
+                    For Each f As Form In Application.OpenForms
+                        If Not f.Modal Then Continue For
+                        If TypeOf f.ActiveControl Is ComboBox And fichero IsNot Nothing Then
+                            f.ActiveControl.Text = fichero
+                            CType(f.AcceptButton, Button).PerformClick()
+                        ElseIf TypeOf f.ActiveControl Is ComboBox Then
+                            CType(f.CancelButton, Button).PerformClick()
+                        Else
+                            avisos.Add(f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f))
+                            f.Close()
+                        End If
+                        Exit For
+                    Next
+                End Sub
+            reloj.Start()
+            GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(control, New Object() {EventArgs.Empty})
+        End Using
     End Sub
 
     Private Function Abrir(ByVal fichero As String) As frmEntrada
