@@ -120,7 +120,9 @@ Public Class frmEntrada
             MsgBox("Error al abrir el fichero " & sFilTmp)
             FileClose(nCanTmp)
         Else
-            tmpNum = ""
+            ' Starts at the last beneficiary's record number, for the sentinel of a table with no
+            ' accounts.
+            tmpNum = New String("0", 6 - Len(Trim(Str(iConReg)))) & Trim(Str(iConReg))
             Try
                 For Each reg In dbDataSet.Tables(NombreTabla).Rows
                     If IsDBNull(reg.Item(2)) Then
@@ -179,9 +181,12 @@ Public Class frmEntrada
                 ' Sentinel key 999999 sorts after every real key. A grid row is only emitted when
                 ' the key changes, so the sentinel forces the last beneficiary to be shown. It
                 ' reuses the last record number because the grid loop reads a record for every
-                ' entry, including this one.
-                iConReg = iConReg + 1
-                TabLib(iConReg) = "999999" & " 1 " & tmpNum
+                ' entry, including this one. With no record at all there is none to reuse, and
+                ' no beneficiary to show.
+                If iConReg > 0 Then
+                    iConReg = iConReg + 1
+                    TabLib(iConReg) = "999999" & " 1 " & tmpNum
+                End If
             Catch exc As Exception
                 MessageBox.Show("ERROR al cargar CUENTAS BENEFICIARIOS:" & vbCrLf & _
                 exc.Message, " -- ", MessageBoxButtons.OK, MessageBoxIcon.Error)

@@ -70,6 +70,16 @@ Public Class frmEntradaTests
             Assert.Equal("", holandes.SubItems(18).Text)
             Assert.Equal("10000221000100000000000", holandes.SubItems(25).Text)
         End Using
+        ' With no accounts at all, every beneficiary is still shown, each with code 3: no account.
+        Using frm As frmEntrada = Abrir(CrearBase("DELETE FROM Cuentas_Beneficiario;"))
+            Assert.Equal(5, Filas(frm).Count)
+            Assert.All(Filas(frm).Cast(Of ListViewItem), Sub(f) Assert.Equal("3", Mid(f.SubItems(25).Text, 7, 1)))
+        End Using
+        ' An empty database shows an empty grid.
+        Using frm As frmEntrada = Abrir(CrearBase("DELETE FROM Cuentas_Beneficiario; DELETE FROM Beneficiarios;"))
+            Assert.Equal(0, Filas(frm).Count)
+            Assert.Empty(avisos)
+        End Using
     End Sub
 
     <Fact>
