@@ -115,8 +115,7 @@ Public Class frmEntrada
         Dim reg As System.Data.DataRow
         Dim tmpNum As String
         nCanTmp = FreeFile()
-        FileOpen(nCanTmp, sFilTmp, OpenMode.Append, OpenAccess.Default, OpenShare.Default)
-        If Err.Number <> 0 Then
+        If abrirFichero(nCanTmp, sFilTmp, OpenMode.Append) <> 0 Then
             MsgBox("Error al abrir el fichero " & sFilTmp)
             FileClose(nCanTmp)
         Else
@@ -219,8 +218,7 @@ Public Class frmEntrada
 
         nCanTmp = FreeFile()
         ' Output truncates the temp file left by an earlier run. cargarCuentas then appends to it.
-        FileOpen(nCanTmp, sFilTmp, OpenMode.Output, OpenAccess.Default, OpenShare.Default)
-        If Err.Number <> 0 Then
+        If abrirFichero(nCanTmp, sFilTmp, OpenMode.Output) <> 0 Then
             MsgBox("Error al abrir el fichero " & sFilTmp)
             FileClose(nCanTmp)
         Else
@@ -323,8 +321,7 @@ Public Class frmEntrada
         nCanTmp = FreeFile()
         ' Binary mode lets each record be fetched by byte offset. The 322-byte stride holds only
         ' while every character is written as one byte.
-        FileOpen(nCanTmp, sFilTmp, OpenMode.Binary, OpenAccess.Default, OpenShare.Default)
-        If Err.Number <> 0 Then
+        If abrirFichero(nCanTmp, sFilTmp, OpenMode.Binary) <> 0 Then
             MsgBox("Error al abrir el fichero " & sFilTmp)
             FileClose(nCanTmp)
         Else
@@ -644,6 +641,15 @@ Public Class frmEntrada
             End If
         End If
     End Sub
+    ''' <summary>
+    ''' FileOpen under an error trap: returns 0 once the file is open, or the error number when it
+    ''' cannot be opened (locked, unwritable or a folder), so that the caller shows its message.
+    ''' </summary>
+    Function abrirFichero(ByVal nCan As Integer, ByVal sFil As String, ByVal modo As OpenMode) As Integer
+        On Error Resume Next
+        FileOpen(nCan, sFil, modo, OpenAccess.Default, OpenShare.Default)
+        abrirFichero = Err.Number
+    End Function
     Sub ConectarBD()
         Dim cnxPrueba As System.Data.OleDb.OleDbConnection
         If My.Computer.FileSystem.FileExists(siAbierta) Then
@@ -681,16 +687,14 @@ Public Class frmEntrada
         Dim fila As ListViewItem
         Dim items As ListView.ListViewItemCollection
         nCanOut = FreeFile()
-        FileOpen(nCanOut, sFilOut, OpenMode.Output, OpenAccess.Default, OpenShare.Default)
-        If Err.Number <> 0 Then
+        If abrirFichero(nCanOut, sFilOut, OpenMode.Output) <> 0 Then
             MsgBox("Error al abrir el fichero " & sFilOut)
             FileClose(nCanOut)
         Else
             nCanLog = FreeFile()
-            FileOpen(nCanLog, sFilLog, OpenMode.Output, OpenAccess.Default, OpenShare.Default)
-            If Err.Number <> 0 Then
+            If abrirFichero(nCanLog, sFilLog, OpenMode.Output) <> 0 Then
                 MsgBox("Error al abrir el fichero " & sFilLog)
-                FileClose(nCanLog)
+                FileClose(nCanOut, nCanLog)
             Else
                 items = ListView1.Items
 

@@ -101,6 +101,16 @@ Public Class frmEntradaTests
                                    "BEN005", "Error BENEFICIARIO SIN NOMBRE", "Error en CODIGO POSTAL",
                                    "Error en NUMERO DE CUENTA 1"}, log.Skip(2).Select(Function(l) Trim(Left(l, 40))))
         Assert.Equal("Proceso terminado - FICHERO CREADO = " & Path.ChangeExtension(fichero, "txt"), avisos.Single())
+        ' A log that cannot be written (here a folder) is reported, and the .txt is closed again.
+        File.Delete(Path.ChangeExtension(fichero, "log"))
+        Directory.CreateDirectory(Path.ChangeExtension(fichero, "log"))
+        Using frm As frmEntrada = Abrir(fichero)
+            Pulsar(frm.Controls("Button1"), Nothing)
+            Directory.Delete(Path.ChangeExtension(fichero, "log"))
+            Pulsar(frm.Controls("Button1"), Nothing)
+        End Using
+        Assert.Equal("Error al abrir el fichero " & Path.ChangeExtension(fichero, "log"), avisos(1))
+        Assert.Equal(5, File.ReadAllLines(Path.ChangeExtension(fichero, "txt")).Length)
     End Sub
 
     <Fact>
@@ -123,7 +133,7 @@ Public Class frmEntradaTests
     End Sub
 
     <Fact>
-    Public Sub Abrir_UnDialogoCanceladoOUnFicheroQueNoEsBaseDeDatosNoCarganNada()
+    Public Sub Abrir_UnDialogoCanceladoUnFicheroQueNoEsBaseDeDatosOUnTemporalQueNoSeAbreNoCarganNada()
         Using frm As frmEntrada = Abrir(Nothing)
             Assert.Equal(0, Filas(frm).Count)
             Assert.Empty(avisos)
@@ -133,6 +143,13 @@ Public Class frmEntradaTests
         Using frm As frmEntrada = Abrir(fichero)
             Assert.Equal(0, Filas(frm).Count)
             Assert.StartsWith("Error", avisos.Single())
+        End Using
+        ' A temp file that cannot be written (here a folder) is reported and loads nothing.
+        fichero = CrearBase("")
+        Directory.CreateDirectory(Path.ChangeExtension(fichero, "tmp"))
+        Using frm As frmEntrada = Abrir(fichero)
+            Assert.Equal(0, Filas(frm).Count)
+            Assert.Equal("Error al abrir el fichero " & Path.ChangeExtension(fichero, "tmp"), avisos.Last())
         End Using
     End Sub
 End Class
