@@ -108,7 +108,8 @@ Public Class frmEntrada
                     End If
                 End If
             End If
-
+            ' Every table has been read, so the connection is closed and the database released.
+            If Not dbConnection Is Nothing Then dbConnection.Close()
         End If
     End Sub
     Sub cargarCuentas(ByRef NombreTabla As String)

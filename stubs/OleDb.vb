@@ -7,6 +7,7 @@ Imports Mono.Data.Sqlite
 Namespace Global.System.Data.OleDb
     Public Class OleDbConnection
         Friend Connection As SqliteConnection
+        Friend Adapters As New Collections.Generic.List(Of SqliteDataAdapter)
 
         Public Sub New(ByVal connectionString As String)
             Dim jet As New Common.DbConnectionStringBuilder()
@@ -20,6 +21,14 @@ Namespace Global.System.Data.OleDb
         Public Sub Open()
             Connection.Open()
         End Sub
+
+        ' SQLite keeps the file open while a command that has read it is not disposed.
+        Public Sub Close()
+            For Each adapter As SqliteDataAdapter In Adapters
+                adapter.SelectCommand.Dispose()
+            Next
+            Connection.Close()
+        End Sub
     End Class
 
     Public Class OleDbDataAdapter
@@ -27,6 +36,7 @@ Namespace Global.System.Data.OleDb
 
         Public Sub New(ByVal selectCommandText As String, ByVal selectConnection As OleDbConnection)
             Adapter = New SqliteDataAdapter(selectCommandText, selectConnection.Connection)
+            selectConnection.Adapters.Add(Adapter)
         End Sub
 
         Public Property MissingSchemaAction() As MissingSchemaAction
