@@ -588,7 +588,6 @@ Public Class frmEntrada
     ''' </summary>
     Sub controlDatos()
         Dim i As Integer
-        Dim int1 As Boolean
         'COMPRUEBO SI TIENE TODOS LOS DATOS DEL TELEX Y SI NO RESULTA ERRONEO PONGO EN SLIBAS EL VALOR ADECUADO
         If Trim(refe) = "" Then Mid(sLiBas, 1, 1) = "1"
         If Trim(nomb) = "" Then Mid(sLiBas, 2, 1) = "1"
@@ -599,26 +598,21 @@ Public Class frmEntrada
             For i = 1 To 4
                 If Len(cuen(i)) > 0 Then
                     ' An account beginning with "ES" gets code 1.
-                    int1 = Mid(cuen(i), 1, 2) = "ES"
-                    If int1 = True Then
+                    If Mid(cuen(i), 1, 2) = "ES" Then
                         Mid(sLiBas, i + 6, 1) = "1"
                     Else
                         ' Code 2 applies when the account's country flag reads "True" and the
                         ' account's first two characters differ from that country's code.
-                        int1 = ueur(i) = "True" And Not abpa(i) = Mid(cuen(i), 1, 2)
-                        If int1 = True Then Mid(sLiBas, i + 6, 1) = "2"
+                        If ueur(i) = "True" And Not abpa(i) = Mid(cuen(i), 1, 2) Then Mid(sLiBas, i + 6, 1) = "2"
                     End If
-                    int1 = Not Trim(swit(i)) = ""
-                    If int1 = True Then
+                    If Not Trim(swit(i)) = "" Then
                         ' A SWIFT code shorter than six characters gets code 1. Otherwise
                         ' characters 5-6, the country part of a BIC, must equal the account's
                         ' country code, or the code is 2. A blank SWIFT code is not flagged.
-                        int1 = Len(Trim(swit(i))) < 6
-                        If int1 = True Then
+                        If Len(Trim(swit(i))) < 6 Then
                             Mid(sLiBas, i + 10, 1) = "1"
                         Else
-                            int1 = Not Mid(swit(i), 5, 2) = abpa(i)
-                            If int1 = True Then Mid(sLiBas, i + 10, 1) = "2"
+                            If Not Mid(swit(i), 5, 2) = abpa(i) Then Mid(sLiBas, i + 10, 1) = "2"
                         End If
                     End If
                 End If
@@ -626,18 +620,14 @@ Public Class frmEntrada
         End If
         ' An empty postcode is accepted. Otherwise a non-numeric value gets 1, a length other than
         ' 5 gets 2, and "00000" gets 3.
-        int1 = Not Trim(cpos) = ""
-        If int1 = True Then
-            int1 = Not IsNumeric(cpos)
-            If int1 = True Then
+        If Not Trim(cpos) = "" Then
+            If Not IsNumeric(cpos) Then
                 Mid(sLiBas, 6, 1) = "1"
             Else
-                int1 = Not Len(Trim(cpos)) = 5
-                If int1 = True Then
+                If Not Len(Trim(cpos)) = 5 Then
                     Mid(sLiBas, 6, 1) = "2"
                 Else
-                    int1 = cpos = "00000"
-                    If int1 = True Then Mid(sLiBas, 6, 1) = "3"
+                    If cpos = "00000" Then Mid(sLiBas, 6, 1) = "3"
                 End If
             End If
         End If
