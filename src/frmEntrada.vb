@@ -199,16 +199,16 @@ Public Class frmEntrada
     ''' Returns 45 characters: the country name padded to 40, then the flag column padded to 5. The
     ''' match is exact and case-sensitive. If no code matches, the function returns Nothing.
     ''' </summary>
-    Function nomPais(ByRef texx As String) As String
-        Dim el1, el2 As String
+    Function nomPais(ByRef codigo As String) As String
+        Dim nombre, marca As String
         Dim i As Integer
         For i = 1 To 300
-            If tPai1(i) = texx Then
-                el1 = tPai2(i) & Space(100)
-                el1 = Mid(el1, 1, 40)
-                el2 = tPai3(i) & Space(100)
-                el2 = Mid(el2, 1, 5)
-                nomPais = el1 & el2
+            If tPai1(i) = codigo Then
+                nombre = tPai2(i) & Space(100)
+                nombre = Mid(nombre, 1, 40)
+                marca = tPai3(i) & Space(100)
+                marca = Mid(marca, 1, 5)
+                nomPais = nombre & marca
                 Exit For
             End If
         Next i
